@@ -101,6 +101,21 @@ Friend Module Formas
         Return tabla.Rows.Cast(Of DataRow)().Select(Function(r) r(nombre).ToString()).ToArray()
     End Function
 
+    ''' <summary>
+    ''' The file holds the rows that the grid lists, field by field (dates as yyyymmdd).
+    ''' </summary>
+    Public Sub IgualALaRejilla(ByVal forma As Form, ByVal archivo As Dbf)
+        Dim tabla As DataTable = CType(Control(Of DataGridView)(forma, "dgv_inscripciones").DataSource, DataTable)
+        Assert.Equal(tabla.Rows.Count, archivo.Registros.Count)
+        For i As Integer = 0 To tabla.Rows.Count - 1
+            For Each columna As DataColumn In tabla.Columns
+                Dim valor As Object = tabla.Rows(i)(columna)
+                Dim esperado As String = If(TypeOf valor Is DateTime, CDate(valor).ToString("yyyyMMdd"), valor.ToString().Trim())
+                Assert.Equal(esperado, archivo.Registros(i)(Left(columna.ColumnName, 10)))
+            Next
+        Next
+    End Sub
+
     Public ReadOnly Documentos As String = My.Computer.FileSystem.SpecialDirectories.MyDocuments
 End Module
 

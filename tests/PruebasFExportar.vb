@@ -53,4 +53,21 @@ Public Class PruebasFExportar
             Assert.False(Control(Of Button)(forma, "b_exportar").Visible)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub Job3_Exportar_ReemplazaEXAUBIConLasInscripcionesListadas()
+        Dim ruta As String = Path.Combine(Documentos, "EXAUBI015.dbf")
+        File.WriteAllText(ruta, "archivo de una exportacion anterior")
+        Using forma As New FExportar(servidor.Cadena, "015"), dialogos As New Dialogos()
+            forma.Show()
+            Control(Of ComboBox)(forma, "cb_ciclo_escolar").SelectedValue = "2024-2025 S1"
+            Control(Of Button)(forma, "b_exportar").PerformClick()
+
+            Dim archivo As New Dbf(ruta)
+            Assert.Equal({"cic_esc C(5,0)", "per_imp C(2,0)", "cve_gpo C(3,0)", "cve_mat C(5,0)", "cve_unica C(7,0)", "cve_ent C(3,0)", "hora C(8,0)", "fecha D(8,0)", "ape_pat C(30,0)", "ape_mat C(30,0)", "nombres C(30,0)", "generacion N(2,0)", "cve_car C(3,0)", "plan N(2,0)", "edo C(1,0)", "sem_actual N(2,0)", "regular C(1,0)", "modif C(8,0)", "carrera C(120,0)"}, archivo.Campos)
+            IgualALaRejilla(forma, archivo)
+            Assert.StartsWith("Se EXPORTARON correctamente los Datos", dialogos.Mensajes.Single())
+            Assert.Equal("click para abrir: " & Documentos & "\EXAUBI015.dbf", Control(Of Label)(forma, "lab_ruta").Text)
+        End Using
+    End Sub
 End Class
