@@ -88,9 +88,6 @@ Namespace Global.System.Data.OleDb
         ''' bound by position, as OLE DB binds them.
         ''' </summary>
         Public Function ExecuteNonQuery() As Integer
-            If Connection.State <> ConnectionState.Open Then
-                Throw New InvalidOperationException("ExecuteNonQuery requires an open connection.")
-            End If
             Dim definicion = crear.Match(CommandText)
             If definicion.Success Then
                 Dim campos As New List(Of CampoDbf)

@@ -99,7 +99,6 @@ Friend Class Columna
     Public Const NVARCHAR As Byte = &HE7
     Public Const INTN As Byte = &H26
     Public Const DECIMALN As Byte = &H6A
-    Public Const FLTN As Byte = &H6D
     Public Const DATETIMN As Byte = &H6F
     Public Const BIGVARBINARY As Byte = &HA5
 
@@ -115,7 +114,7 @@ Friend Class Columna
     Public Sub New(ByVal nombre As String, ByVal tipo As Type, ByVal declarado As String)
         Me.Nombre = nombre
         Select Case Type.GetTypeCode(tipo)
-            Case TypeCode.Boolean, TypeCode.Byte, TypeCode.Int16, TypeCode.Int32, TypeCode.Int64
+            Case TypeCode.Int32, TypeCode.Int64
                 Me.Tipo = INTN
             Case TypeCode.Decimal
                 Me.Tipo = DECIMALN
@@ -124,8 +123,6 @@ Friend Class Columna
                     Precision = CByte(medida.Groups(1).Value)
                     Escala = CByte(Val(medida.Groups(2).Value))
                 End If
-            Case TypeCode.Single, TypeCode.Double
-                Me.Tipo = FLTN
             Case TypeCode.DateTime
                 Me.Tipo = DATETIMN
             Case Else

@@ -281,16 +281,16 @@ Friend Class Lector
     Public Function InfoTipo() As TipoTds
         Dim tipo As New TipoTds With {.Tipo = Octeto()}
         Select Case tipo.Tipo
-            Case &H26, &H68, &H6D, &H6F
+            Case &H26, &H6F
                 tipo.Largo = Octeto()
             Case &H6A, &H6C
                 tipo.Largo = Octeto()
                 Octeto()
                 tipo.Escala = Octeto()
-            Case &HA7, &HAF, &HE7, &HEF
+            Case &HA7, &HAF, &HE7
                 tipo.Largo = Entero16()
                 Saltar(5)
-            Case &HA5, &HAD
+            Case &HA5
                 tipo.Largo = Entero16()
             Case Else
                 Throw New NotSupportedException("Tipo TDS no soportado: " & tipo.Tipo)
@@ -300,13 +300,13 @@ Friend Class Lector
 
     Public Function Valor(ByVal tipo As TipoTds) As Object
         Select Case tipo.Tipo
-            Case &HA7, &HAF, &HE7, &HEF, &HA5, &HAD
+            Case &HA7, &HAF, &HE7, &HA5
                 Dim bytes() As Byte = If(tipo.Largo = &HFFFF, Plp(), Corto())
                 If bytes Is Nothing Then
                     Return DBNull.Value
                 End If
                 Select Case tipo.Tipo
-                    Case &HE7, &HEF
+                    Case &HE7
                         Return Text.Encoding.Unicode.GetString(bytes)
                     Case &HA7, &HAF
                         Return ansi.GetString(bytes)
@@ -321,11 +321,7 @@ Friend Class Lector
         Dim valorBytes() As Byte = Bloque(largo)
         Select Case tipo.Tipo
             Case &H26
-                Return If(largo = 8, BitConverter.ToInt64(valorBytes, 0), If(largo = 4, BitConverter.ToInt32(valorBytes, 0), If(largo = 2, BitConverter.ToInt16(valorBytes, 0), CLng(valorBytes(0)))))
-            Case &H68
-                Return valorBytes(0) <> 0
-            Case &H6D
-                Return If(largo = 8, BitConverter.ToDouble(valorBytes, 0), BitConverter.ToSingle(valorBytes, 0))
+                Return If(largo = 8, BitConverter.ToInt64(valorBytes, 0), BitConverter.ToInt32(valorBytes, 0))
             Case &H6F
                 Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(valorBytes, 0)).AddMilliseconds(BitConverter.ToUInt32(valorBytes, 4) / 0.3)
             Case Else
@@ -490,9 +486,6 @@ Friend Class Respuesta
                     Case Columna.INTN
                         escritor.Write(CByte(4))
                         escritor.Write(Convert.ToInt32(valor))
-                    Case Columna.FLTN
-                        escritor.Write(CByte(8))
-                        escritor.Write(Convert.ToDouble(valor))
                     Case Columna.DATETIMN
                         Dim fecha As DateTime = Convert.ToDateTime(valor)
                         escritor.Write(CByte(8))
