@@ -40,11 +40,11 @@ Namespace Global.System.Data.OleDb
         End Sub
     End Class
 
+    ''' <summary>
+    ''' The value goes into the field's type; OleDbType and size are not needed for that.
+    ''' </summary>
     Public Class OleDbParameter
         Public Property ParameterName() As String
-        Public Property OleDbType() As OleDbType
-        Public Property Size() As Integer
-        Public Property SourceColumn() As String
         Public Property Value() As Object
     End Class
 
@@ -60,7 +60,7 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Overloads Function Add(ByVal parameterName As String, ByVal oleDbType As OleDbType, Optional ByVal size As Integer = 0, Optional ByVal sourceColumn As String = Nothing) As OleDbParameter
-            Dim parametro As New OleDbParameter With {.ParameterName = parameterName, .OleDbType = oleDbType, .Size = size, .SourceColumn = sourceColumn}
+            Dim parametro As New OleDbParameter With {.ParameterName = parameterName}
             Add(parametro)
             Return parametro
         End Function
@@ -111,12 +111,9 @@ Namespace Global.System.Data.OleDb
         End Function
 
         ''' <summary>
-        ''' The table's file in the connection's folder; a name without extension gets ".dbf".
+        ''' The table's file (its name holds the extension) in the connection's folder.
         ''' </summary>
         Private Function RutaTabla(ByVal tabla As String) As String
-            If IO.Path.GetExtension(tabla) = "" Then
-                tabla &= ".dbf"
-            End If
             Return IO.Path.Combine(Connection.DataSource, tabla)
         End Function
 
@@ -125,7 +122,6 @@ Namespace Global.System.Data.OleDb
     End Class
 
     Public Class OleDbDataAdapter
-        Implements IDisposable
 
         Public Sub New(ByVal selectCommandText As String, ByVal selectConnection As OleDbConnection)
             SelectCommand = New OleDbCommand(selectCommandText, selectConnection)
@@ -145,9 +141,6 @@ Namespace Global.System.Data.OleDb
             Dim ruta As String = IO.Path.Combine(IO.Path.GetDirectoryName(origen), SelectCommand.CommandText & IO.Path.GetExtension(origen))
             Return ArchivoDbf.Leer(ruta, dataTable)
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
     ''' <summary>
