@@ -67,12 +67,12 @@ Module Servidor
     ''' <summary>
     ''' Runs the body of a procedure of db/ZALTANO.sql with its @parameters bound.
     ''' </summary>
-    Friend Function EjecutarProcedimiento(ByVal nombre As String, ByVal parametros As IDictionary(Of String, Object), ByRef afectadas As Integer) As List(Of Resultado)
+    Friend Function EjecutarProcedimiento(ByVal nombre As String, ByVal parametros As IDictionary(Of String, Object)) As List(Of Resultado)
         Dim cuerpo As String = Nothing
         If Not procedimientos.TryGetValue(nombre, cuerpo) Then
             Throw New InvalidOperationException("Could not find stored procedure '" & nombre & "'.")
         End If
-        Return Ejecutar(cuerpo, parametros, afectadas)
+        Return Ejecutar(cuerpo, parametros, 0)
     End Function
 End Module
 

@@ -170,8 +170,7 @@ Friend Class Sesion
             lector.Octeto()
             parametros(parametro) = lector.Valor(lector.InfoTipo())
         End While
-        Dim afectadas As Integer
-        For Each resultado As Resultado In EjecutarProcedimiento(nombre, parametros, afectadas)
+        For Each resultado As Resultado In EjecutarProcedimiento(nombre, parametros)
             respuesta.Resultado(resultado)
             respuesta.Done(DONE_MORE Or DONE_COUNT, resultado.Filas.Count, &HFF)
         Next
