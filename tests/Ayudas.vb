@@ -117,6 +117,11 @@ Friend Module Formas
     End Sub
 
     Public ReadOnly Documentos As String = My.Computer.FileSystem.SpecialDirectories.MyDocuments
+
+    ''' <summary>
+    ''' The cycles of the sample data in the order the combo boxes list them.
+    ''' </summary>
+    Public ReadOnly CiclosDeMuestra() As String = {"[Elige]", "2025-2026 S1", "2024-2025 S2", "2024-2025 S1", "1900-1901 S1"}
 End Module
 
 ''' <summary>

@@ -12,7 +12,7 @@ Public Class PruebasFExportar
             forma.Show()
             Dim combo = Control(Of ComboBox)(forma, "cb_ciclo_escolar")
 
-            Assert.Equal({"[Elige]", "2025-2026 S1", "2024-2025 S2", "2024-2025 S1", "1900-1901 S1"}, combo.Items.Cast(Of DataRowView)().Select(Function(r) r("ciclo2")))
+            Assert.Equal(CiclosDeMuestra, combo.Items.Cast(Of DataRowView)().Select(Function(r) r("ciclo2")))
             Assert.Equal("[Elige]", combo.Text)
         End Using
     End Sub

@@ -11,7 +11,7 @@ Public Class PruebasFExportarExamenUbicacion
         Using forma As New FExportarExamenUbicacion(servidor.Cadena, "015")
             forma.Show()
 
-            Assert.Equal({"[Elige]", "2025-2026 S1", "2024-2025 S2", "2024-2025 S1", "1900-1901 S1"}, Control(Of ComboBox)(forma, "cb_ciclo_escolar").Items.Cast(Of DataRowView)().Select(Function(r) r("ciclo2")))
+            Assert.Equal(CiclosDeMuestra, Control(Of ComboBox)(forma, "cb_ciclo_escolar").Items.Cast(Of DataRowView)().Select(Function(r) r("ciclo2")))
         End Using
     End Sub
 
