@@ -287,6 +287,7 @@ Public Class FExportarExamenUbicacion
                         Dim estado As String
 
                         estado = frm_fotos.ShowDialog
+                        frm_fotos.Dispose()
 
                         If estado <> "ninguno" Then
                         End If

@@ -182,7 +182,7 @@ Public Class FExportar_Actualizar_Datos
         Me.dgv_inscripciones = Prepara_Columnas_DataGridView(dgv_inscripciones)
 
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
-            For i As Short = 0 To dt.Rows.Count - 1
+            For i As Integer = 0 To dt.Rows.Count - 1
                 dt_gridview = Inserta_Renglones_DataTablexCodigo(dt.Rows(i), dt_gridview, i, contador)
                 If (i + 1) >= dt.Rows.Count Then
                     Exit For
@@ -205,7 +205,7 @@ Public Class FExportar_Actualizar_Datos
 
     End Sub
 
-    Private Function Inserta_Renglones_DataTablexCodigo(ByVal obj_participantes As DataRow, ByVal DT_gridview As DataTable, ByVal indice As Short, ByRef contador As Short) As DataTable
+    Private Function Inserta_Renglones_DataTablexCodigo(ByVal obj_participantes As DataRow, ByVal DT_gridview As DataTable, ByVal indice As Integer, ByRef contador As Short) As DataTable
         Dim renglon As DataRow = Nothing
 
         renglon = DT_gridview.NewRow()
@@ -338,6 +338,9 @@ Public Class FExportar_Actualizar_Datos
                 End If
 
 
+            Else
+                Me.b_mostrar.Visible = True
+                Me.b_mostrar.Refresh()
             End If
 
         Else
@@ -765,14 +768,14 @@ Public Class FExportar_Actualizar_Datos
             MessageBox.Show(ex.ToString, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.DoEvents()
             If sqlconexion.State = ConnectionState.Open Then sqlconexion.Close()
-            Return False
+            Return True
         End Try
         If sqlconexion.State = ConnectionState.Open Then sqlconexion.Close()
         If dt_datos IsNot Nothing AndAlso dt_datos.Rows.Count > 0 Then
             Application.DoEvents()
             Dim dato_valido As Double = 0
             Try
-                For i As Short = 0 To dt_datos.Rows.Count - 1
+                For i As Integer = 0 To dt_datos.Rows.Count - 1
                     Application.DoEvents()
                     ' Each cve_unica must convert with CDbl. The first value that cannot,
                     ' including DBNull, ends the check and returns True. This tests that the value

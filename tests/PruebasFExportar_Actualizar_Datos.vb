@@ -84,6 +84,14 @@ Public Class PruebasFExportar_Actualizar_Datos
     End Sub
 
     <Fact>
+    Public Sub Mostrar_MasDe32767Registros_LosLista()
+        Using forma As New FExportar_Actualizar_Datos(servidor.Cadena, "015"), dialogos As New Dialogos(Actualizacion(Enumerable.Repeat("1500101", 32768).ToArray()))
+            Assert.Empty(Mostrar(forma, dialogos))
+            Assert.Equal(32768, Columna(forma, "cve_unica").Length)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Mostrar_CopiadosNoCoincidenConLeidos_SeDetiene()
         ' A trigger on the stand-in's SQLite doubles every staged row.
         servidor.Consultar("CREATE TRIGGER duplica AFTER INSERT ON Actualizar_Datos_ZALTANO BEGIN INSERT INTO Actualizar_Datos_ZALTANO (cve_unica) VALUES (NEW.cve_unica); END")
@@ -91,6 +99,7 @@ Public Class PruebasFExportar_Actualizar_Datos
             Using forma As New FExportar_Actualizar_Datos(servidor.Cadena, "015"), dialogos As New Dialogos(Actualizacion("1500101", "1500102"))
                 Assert.Equal("NO coinciden los registros a Copiar" & vbCrLf & vbCrLf & "A copiar : 2   Copiados: 4", Mostrar(forma, dialogos).First())
                 Assert.False(Control(Of Button)(forma, "b_exportar").Visible)
+                Assert.True(Control(Of Button)(forma, "b_mostrar").Visible)
             End Using
         Finally
             servidor.Consultar("DROP TRIGGER duplica")
