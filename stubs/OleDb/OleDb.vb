@@ -262,8 +262,8 @@ Namespace Global.System.Data.OleDb
 
         ''' <summary>
         ''' Reads the records that are not deleted into tabla, adding the columns it lacks: C as
-        ''' String with trailing blanks cut, N as Decimal, D as DateTime and L as Boolean, blanks as
-        ''' null.
+        ''' String with trailing blanks cut (a blank one as ""), N as Decimal, D as DateTime and L as
+        ''' Boolean, their blanks as null.
         ''' </summary>
         Public Function Leer(ByVal ruta As String, ByVal tabla As DataTable) As Integer
             Dim datos() As Byte = IO.File.ReadAllBytes(ruta)
@@ -285,7 +285,7 @@ Namespace Global.System.Data.OleDb
                 Dim fila As DataRow = tabla.NewRow()
                 For Each c In campos
                     Dim valor As String = texto.GetString(datos, posicion + c.Posicion, c.Ancho)
-                    If valor.Trim() = "" Then
+                    If valor.Trim() = "" AndAlso c.Tipo <> "C"c Then
                         Continue For
                     End If
                     Select Case c.Tipo
