@@ -7,7 +7,7 @@ Public Class PruebasFExportar
     End Sub
 
     <Fact>
-    Public Sub Job1_AlAbrir_LlenaCiclosEscolaresConElPrimeroElige()
+    Public Sub AlAbrir_LlenaCiclosEscolaresConElPrimeroElige()
         Using forma As New FExportar(servidor.Cadena, "015")
             forma.Show()
             Dim combo = Control(Of ComboBox)(forma, "cb_ciclo_escolar")
@@ -18,7 +18,7 @@ Public Class PruebasFExportar
     End Sub
 
     <Fact>
-    Public Sub Job2_ElegirCiclo_ListaSusInscripcionesYElDetalle()
+    Public Sub ElegirCiclo_ListaSusInscripcionesYElDetalle()
         Using forma As New FExportar(servidor.Cadena, "015"), dialogos As New Dialogos()
             forma.Show()
             Control(Of ComboBox)(forma, "cb_ciclo_escolar").SelectedValue = "2024-2025 S1"
@@ -55,7 +55,7 @@ Public Class PruebasFExportar
     End Sub
 
     <Fact>
-    Public Sub Job3_Exportar_ReemplazaEXAUBIConLasInscripcionesListadas()
+    Public Sub Exportar_ReemplazaEXAUBIConLasInscripcionesListadas()
         Dim ruta As String = Path.Combine(Documentos, "EXAUBI015.dbf")
         File.WriteAllText(ruta, "archivo de una exportacion anterior")
         Using forma As New FExportar(servidor.Cadena, "015"), dialogos As New Dialogos()

@@ -7,7 +7,7 @@ Public Class PruebasFExportarExamenUbicacion
     End Sub
 
     <Fact>
-    Public Sub Job4_AlAbrir_LlenaCiclosEscolares1()
+    Public Sub AlAbrir_LlenaCiclosEscolares1()
         Using forma As New FExportarExamenUbicacion(servidor.Cadena, "015")
             forma.Show()
 
@@ -16,7 +16,7 @@ Public Class PruebasFExportarExamenUbicacion
     End Sub
 
     <Fact>
-    Public Sub Job5_ElegirCiclo_ListaSoloLosAlumnosInscritosDeSuEntidad()
+    Public Sub ElegirCiclo_ListaSoloLosAlumnosInscritosDeSuEntidad()
         Using forma As New FExportarExamenUbicacion(servidor.Cadena, "015"), dialogos As New Dialogos()
             forma.Show()
             Control(Of ComboBox)(forma, "cb_ciclo_escolar").SelectedValue = "2024-2025 S1"
@@ -29,7 +29,7 @@ Public Class PruebasFExportarExamenUbicacion
     End Sub
 
     <Fact>
-    Public Sub Job6_Exportar_EscribeZALTANOYLasFotosDeLosListados()
+    Public Sub Exportar_EscribeZALTANOYLasFotosDeLosListados()
         Dim carpeta As String = Path.Combine(Documentos, "015")
         If Directory.Exists(carpeta) Then
             Directory.Delete(carpeta, True)

@@ -26,7 +26,7 @@ Public Class PruebasFExportar_Actualizar_Datos
     End Function
 
     <Fact>
-    Public Sub Job7_Mostrar_CopiaElArchivoYListaConLosDatosDeLaFacultad()
+    Public Sub Mostrar_CopiaElArchivoYListaConLosDatosDeLaFacultad()
         Using forma As New FExportar_Actualizar_Datos(servidor.Cadena, "015"), dialogos As New Dialogos(Actualizacion("1500102", "1500101", "1100201"))
             Assert.Empty(Mostrar(forma, dialogos))
 
@@ -41,7 +41,7 @@ Public Class PruebasFExportar_Actualizar_Datos
     End Sub
 
     <Fact>
-    Public Sub Job8_Exportar_EscribeACTUAConLoListado()
+    Public Sub Exportar_EscribeACTUAConLoListado()
         Dim ruta As String = Path.Combine(Documentos, "ACTUA015.dbf")
         Using forma As New FExportar_Actualizar_Datos(servidor.Cadena, "015"), dialogos As New Dialogos(Actualizacion("1500101", "1100202"))
             Mostrar(forma, dialogos)
