@@ -399,7 +399,7 @@ Public Class FExportar_Actualizar_Datos
         Me.lab_estado.Refresh()
         ' For Jet's dBASE driver, Data Source is the folder and each table is a file in it. CREATE
         ' TABLE with archivo therefore writes e.g. Documents\ACTUA015.dbf.
-        Dim caene_conexion As String = "Provider = Microsoft.Jet.OLEDB.4.0;Data Source = " + ruta_archivo + ";Extended Properties = dBASE IV;User ID=Admin;Password=;"
+        Dim cadena_conexion As String = "Provider = Microsoft.Jet.OLEDB.4.0;Data Source = " + ruta_archivo + ";Extended Properties = dBASE IV;User ID=Admin;Password=;"
         Try
             'Si el archivo existe lo Borra para crearlo de nuevo
             If File.Exists(ruta_archivo + archivo) = True Then
@@ -407,7 +407,7 @@ Public Class FExportar_Actualizar_Datos
                 ' already exists.
                 File.Delete(ruta_archivo + archivo)
             End If
-            Using conne As New OleDb.OleDbConnection(caene_conexion)
+            Using conne As New OleDb.OleDbConnection(cadena_conexion)
                 Dim tabla_sql = "CREATE TABLE " + archivo + " ( cve_unica Varchar(7) , ape_pat Varchar(30), ape_mat Varchar(30), nombres Varchar(30), edo_sies Varchar(2), generacion Integer,  niv_esp char(5),  nivel_sig Varchar(30), cve_ent Varchar(3), car_zaltano char(3), carreradui Varchar(45), car_fac Varchar(3), carrerafac Varchar(45),  edo_fac char(2),  sem_act Varchar(2), gen_fac Integer ) "
                 Using cmd_sql As New OleDb.OleDbCommand(tabla_sql, conne)
                     conne.Open()
