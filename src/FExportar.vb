@@ -370,41 +370,41 @@ Public Class FExportar
         Return dt_nueva
     End Function
 
-    Private Function Prepara_Columnas_DataGridView(ByVal dgv_promedio As DataGridView) As DataGridView
-        dgv_promedio = Configura_Columna(dgv_promedio, "cic_esc", "cic_esc", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
-        dgv_promedio = Configura_Columna(dgv_promedio, "per_imp", "per_imp", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleLeft, Color.White, 0)
-        dgv_promedio = Configura_Columna(dgv_promedio, "cve_gpo", "cve_gpo", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
-        dgv_promedio = Configura_Columna(dgv_promedio, "cve_mat", "cve_mat", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "cve_unica", "cve_unica", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
-        dgv_promedio = Configura_Columna(dgv_promedio, "cve_ent", "cve_ent", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "hora", "hora", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "fecha", "fecha", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "ape_pat", "ape_pat", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "ape_mat", "ape_mat", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "nombres", "nombres", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "generacion", "generacion", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "cve_car", "cve_car", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "plan", "plan", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "edo", "edo", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "sem_actual", "sem_actual", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "regular", "regular", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "modif", "modif", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "carrera", "carrera", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        Return dgv_promedio
+    Private Function Prepara_Columnas_DataGridView(ByVal dgv_datos As DataGridView) As DataGridView
+        dgv_datos = Configura_Columna(dgv_datos, "cic_esc", "cic_esc", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
+        dgv_datos = Configura_Columna(dgv_datos, "per_imp", "per_imp", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleLeft, Color.White, 0)
+        dgv_datos = Configura_Columna(dgv_datos, "cve_gpo", "cve_gpo", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
+        dgv_datos = Configura_Columna(dgv_datos, "cve_mat", "cve_mat", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "cve_unica", "cve_unica", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
+        dgv_datos = Configura_Columna(dgv_datos, "cve_ent", "cve_ent", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "hora", "hora", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "fecha", "fecha", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "ape_pat", "ape_pat", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "ape_mat", "ape_mat", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "nombres", "nombres", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "generacion", "generacion", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "cve_car", "cve_car", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "plan", "plan", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "edo", "edo", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "sem_actual", "sem_actual", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "regular", "regular", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "modif", "modif", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "carrera", "carrera", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        Return dgv_datos
     End Function
 
 
-    Private Function Configura_Columna(ByVal dgv_promedio As DataGridView, ByVal col_nombre As String, ByVal encabezado As String, ByVal visible As Boolean, ByVal solo_lectura As Boolean, ByVal agregada As Boolean, ByVal align_header As DataGridViewContentAlignment, ByVal align_cell As DataGridViewContentAlignment, ByVal col_col As Drawing.Color, Optional ByVal ancho As Int16 = 0) As DataGridView
+    Private Function Configura_Columna(ByVal dgv_datos As DataGridView, ByVal col_nombre As String, ByVal encabezado As String, ByVal visible As Boolean, ByVal solo_lectura As Boolean, ByVal agregada As Boolean, ByVal align_header As DataGridViewContentAlignment, ByVal align_cell As DataGridViewContentAlignment, ByVal col_col As Drawing.Color, Optional ByVal ancho As Int16 = 0) As DataGridView
 
-        dgv_promedio.Font = New Font("ARIAL", 9)
+        dgv_datos.Font = New Font("ARIAL", 9)
 
-        dgv_promedio.Columns(col_nombre).HeaderCell.Style.Alignment = align_header
-        dgv_promedio.Columns(col_nombre).DefaultCellStyle.Alignment = align_cell
-        dgv_promedio.Columns(col_nombre).SortMode = DataGridViewColumnSortMode.NotSortable
-        dgv_promedio.Columns(col_nombre).Visible = visible
-        dgv_promedio.Columns(col_nombre).HeaderText = encabezado
+        dgv_datos.Columns(col_nombre).HeaderCell.Style.Alignment = align_header
+        dgv_datos.Columns(col_nombre).DefaultCellStyle.Alignment = align_cell
+        dgv_datos.Columns(col_nombre).SortMode = DataGridViewColumnSortMode.NotSortable
+        dgv_datos.Columns(col_nombre).Visible = visible
+        dgv_datos.Columns(col_nombre).HeaderText = encabezado
 
-        Return dgv_promedio
+        Return dgv_datos
 
     End Function
 

@@ -94,16 +94,16 @@ Public Class FExportarExamenUbicacion
     ''' Sets alignment, visibility and header text, and disables sorting, for one column that
     ''' already exists in the bound grid. The font is reset on every call.
     ''' </summary>
-    Private Function Configura_Columna(ByVal dgv_promedio As DataGridView, ByVal col_nombre As String, ByVal encabezado As String, ByVal visible As Boolean, ByVal solo_lectura As Boolean, ByVal agregada As Boolean, ByVal align_header As DataGridViewContentAlignment, ByVal align_cell As DataGridViewContentAlignment, ByVal col_col As System.Drawing.Color, Optional ByVal ancho As Short = 0) As DataGridView
-        dgv_promedio.Font = New System.Drawing.Font("ARIAL", 9)
+    Private Function Configura_Columna(ByVal dgv_datos As DataGridView, ByVal col_nombre As String, ByVal encabezado As String, ByVal visible As Boolean, ByVal solo_lectura As Boolean, ByVal agregada As Boolean, ByVal align_header As DataGridViewContentAlignment, ByVal align_cell As DataGridViewContentAlignment, ByVal col_col As System.Drawing.Color, Optional ByVal ancho As Short = 0) As DataGridView
+        dgv_datos.Font = New System.Drawing.Font("ARIAL", 9)
 
-        dgv_promedio.Columns.Item(col_nombre).HeaderCell.Style.Alignment = align_header
-        dgv_promedio.Columns.Item(col_nombre).DefaultCellStyle.Alignment = align_cell
-        dgv_promedio.Columns.Item(col_nombre).SortMode = DataGridViewColumnSortMode.NotSortable
-        dgv_promedio.Columns.Item(col_nombre).Visible = visible
-        dgv_promedio.Columns.Item(col_nombre).HeaderText = encabezado
+        dgv_datos.Columns.Item(col_nombre).HeaderCell.Style.Alignment = align_header
+        dgv_datos.Columns.Item(col_nombre).DefaultCellStyle.Alignment = align_cell
+        dgv_datos.Columns.Item(col_nombre).SortMode = DataGridViewColumnSortMode.NotSortable
+        dgv_datos.Columns.Item(col_nombre).Visible = visible
+        dgv_datos.Columns.Item(col_nombre).HeaderText = encabezado
 
-        Return dgv_promedio
+        Return dgv_datos
     End Function
     Private Function Prepara_Columnas_DataGridView(ByVal dgv_datos As DataGridView) As DataGridView
         dgv_datos = Configura_Columna(dgv_datos, "cve_unica", "cve_unica", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)

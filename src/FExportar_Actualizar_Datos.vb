@@ -132,39 +132,39 @@ Public Class FExportar_Actualizar_Datos
     ''' <summary>
     ''' Every col_nombre must exist in the grid's columns, or the Columns(col_nombre) lookup throws.
     ''' </summary>
-    Private Function Configura_Columna(ByVal dgv_promedio As DataGridView, ByVal col_nombre As String, ByVal encabezado As String, ByVal visible As Boolean, ByVal solo_lectura As Boolean, ByVal agregada As Boolean _
+    Private Function Configura_Columna(ByVal dgv_datos As DataGridView, ByVal col_nombre As String, ByVal encabezado As String, ByVal visible As Boolean, ByVal solo_lectura As Boolean, ByVal agregada As Boolean _
                                      , ByVal align_header As DataGridViewContentAlignment, ByVal align_cell As DataGridViewContentAlignment, ByVal col_col As Color, Optional ByVal ancho As Short = 0) As DataGridView
-        dgv_promedio.Font = New System.Drawing.Font("ARIAL", 9.0!)
+        dgv_datos.Font = New System.Drawing.Font("ARIAL", 9.0!)
 
-        dgv_promedio.Columns(col_nombre).HeaderCell.Style.Alignment = align_header
+        dgv_datos.Columns(col_nombre).HeaderCell.Style.Alignment = align_header
 
-        dgv_promedio.Columns(col_nombre).DefaultCellStyle.Alignment = align_cell
-        dgv_promedio.Columns(col_nombre).SortMode = DataGridViewColumnSortMode.NotSortable
-        dgv_promedio.Columns(col_nombre).Visible = visible
-        dgv_promedio.Columns(col_nombre).HeaderText = encabezado
-        Return dgv_promedio
+        dgv_datos.Columns(col_nombre).DefaultCellStyle.Alignment = align_cell
+        dgv_datos.Columns(col_nombre).SortMode = DataGridViewColumnSortMode.NotSortable
+        dgv_datos.Columns(col_nombre).Visible = visible
+        dgv_datos.Columns(col_nombre).HeaderText = encabezado
+        Return dgv_datos
     End Function
 
-    Private Function Prepara_Columnas_DataGridView(ByVal dgv_promedio As DataGridView) As DataGridView
-        dgv_promedio = Configura_Columna(dgv_promedio, "cve_unica", "cve_unica", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
+    Private Function Prepara_Columnas_DataGridView(ByVal dgv_datos As DataGridView) As DataGridView
+        dgv_datos = Configura_Columna(dgv_datos, "cve_unica", "cve_unica", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
 
-        dgv_promedio = Configura_Columna(dgv_promedio, "ape_pat", "ape_pat", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleLeft, Color.White, 0)
+        dgv_datos = Configura_Columna(dgv_datos, "ape_pat", "ape_pat", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleLeft, Color.White, 0)
 
-        dgv_promedio = Configura_Columna(dgv_promedio, "ape_mat", "ape_mat", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
-        dgv_promedio = Configura_Columna(dgv_promedio, "nombres", "nombres", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "edo_sies", "edo_sies", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
-        dgv_promedio = Configura_Columna(dgv_promedio, "generacion", "generacion", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "niv_esp", "niv_esp", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "nivel_sig", "nivel_sig", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "cve_ent", "cve_ent", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "car_zaltano", "car_zaltano", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "carreradui", "carreradui", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "car_fac", "car_fac", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "carrerafac", "carrerafac", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "edo_fac", "edo_fac", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "sem_act", "sem_act", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        dgv_promedio = Configura_Columna(dgv_promedio, "gen_fac", "gen_fac", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
-        Return dgv_promedio
+        dgv_datos = Configura_Columna(dgv_datos, "ape_mat", "ape_mat", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
+        dgv_datos = Configura_Columna(dgv_datos, "nombres", "nombres", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "edo_sies", "edo_sies", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
+        dgv_datos = Configura_Columna(dgv_datos, "generacion", "generacion", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "niv_esp", "niv_esp", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "nivel_sig", "nivel_sig", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "cve_ent", "cve_ent", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "car_zaltano", "car_zaltano", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "carreradui", "carreradui", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "car_fac", "car_fac", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "carrerafac", "carrerafac", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "edo_fac", "edo_fac", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "sem_act", "sem_act", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        dgv_datos = Configura_Columna(dgv_datos, "gen_fac", "gen_fac", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.White, 3)
+        Return dgv_datos
     End Function
 
     Private Sub Configura_DataGridView(ByVal dt As DataTable)
