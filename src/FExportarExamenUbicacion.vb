@@ -283,7 +283,7 @@ Public Class FExportarExamenUbicacion
                     Next
 
                     If lista_cadena <> "" Then
-                        Dim frm_fotos As New ExportarFotos_BDArchivo.FormExportar(My.Settings.conexion.ToString(), lista_cadena, ruta_archivo + facultad)
+                        Dim frm_fotos As New ExportarFotos_BDArchivo.FormExportar(My.Settings.conexion, lista_cadena, ruta_archivo + facultad)
                         Dim estado As String
 
                         estado = frm_fotos.ShowDialog
@@ -422,7 +422,7 @@ Public Class FExportarExamenUbicacion
             For Each valor As Byte In bytes
                 contador += 1
 
-                If Convert.ToInt32(valor) >= 32 And Convert.ToInt32(valor) <= 126 Or Convert.ToInt32(valor) = 10 Then
+                If valor >= 32 And valor <= 126 Or valor = 10 Then
                     BytesResult(n) = valor
                     n += 1
                 End If
